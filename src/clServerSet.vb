@@ -305,43 +305,44 @@ Public Class clServerSet
     ''' </summary>
     Public Sub SaveSettings()
         Dim ServSet As New dsServerSet
+        Dim Key As String = If(AppSettingFor = ObberenApplication.Premium2022, Ownership2022, Ownership)
         Dim tRow As dsServerSet.tblServersRow
         For iCnt As Integer = 0 To InnerList.Count - 1
             Dim ServSetDT As clServerSetDT = CType(InnerList.Item(iCnt), clServerSetDT)
             tRow = ServSet.tblServers.NewtblServersRow
             tRow.ServerName = ServSetDT.ServerName
             Try
-                tRow.ServerLocation = CType(oEnc.uEncryptString(ServSetDT.ServerLocation, Ownership), String)
+                tRow.ServerLocation = CType(oEnc.uEncryptString(ServSetDT.ServerLocation, Key), String)
             Catch ex As Exception
                 tRow.ServerLocation = ""
             End Try
 
             Try
-                tRow.UserName = CType(oEnc.uEncryptString(ServSetDT.UserName, Ownership), String)
+                tRow.UserName = CType(oEnc.uEncryptString(ServSetDT.UserName, Key), String)
             Catch ex As Exception
                 tRow.UserName = ""
             End Try
 
             Try
-                tRow.Password = CType(oEnc.uEncryptString(ServSetDT.Password, Ownership), String)
+                tRow.Password = CType(oEnc.uEncryptString(ServSetDT.Password, Key), String)
             Catch ex As Exception
                 tRow.Password = ""
             End Try
 
             Try
-                tRow.CloudUsername = CType(oEnc.uEncryptString(ServSetDT.CloudUsername, Ownership), String)
+                tRow.CloudUsername = CType(oEnc.uEncryptString(ServSetDT.CloudUsername, Key), String)
             Catch ex As Exception
                 tRow.CloudUsername = ""
             End Try
 
             Try
-                tRow.CloudPassword = CType(oEnc.uEncryptString(ServSetDT.CloudPassword, Ownership), String)
+                tRow.CloudPassword = CType(oEnc.uEncryptString(ServSetDT.CloudPassword, Key), String)
             Catch ex As Exception
                 tRow.CloudPassword = ""
             End Try
 
             Try
-                tRow.SerialNumber = CType(oEnc.uEncryptString(ServSetDT.SerialNumber, Ownership), String)
+                tRow.SerialNumber = CType(oEnc.uEncryptString(ServSetDT.SerialNumber, Key), String)
             Catch ex As Exception
                 tRow.SerialNumber = ""
             End Try

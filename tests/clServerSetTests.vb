@@ -14,14 +14,16 @@ Public Class clServerSetTests
             .Port = 1500, .ActiveServer = Active, .VPNMode = True, .CloudUsername = "cloud", .CloudPassword = "cloudpw", .SerialNumber = "SN-" & Name}
     End Function
 
-    <Fact>
-    Public Sub SavedListIsReadBack()
-        Dim ServSet As New clServerSet(clServerSet.ObberenApplication.Premium2023)
+    <Theory>
+    <InlineData(clServerSet.ObberenApplication.Premium2023)>
+    <InlineData(clServerSet.ObberenApplication.Premium2022)>
+    Public Sub SavedListIsReadBack(ByVal Edition As clServerSet.ObberenApplication)
+        Dim ServSet As New clServerSet(Edition)
         ServSet.Add(NewEntry("Main", False))
         ServSet.Add(NewEntry("Backup", True))
         ServSet.SaveSettings()
 
-        Dim ReadBack As New clServerSet(clServerSet.ObberenApplication.Premium2023)
+        Dim ReadBack As New clServerSet(Edition)
         Assert.Equal(2, ReadBack.Count)
         For iCnt As Integer = 0 To 1
             Dim Saved As clServerSetDT = ServSet(iCnt), Loaded As clServerSetDT = ReadBack(iCnt)
@@ -29,5 +31,39 @@ Public Class clServerSetTests
                          {Loaded.ServerName, Loaded.ServerLocation, Loaded.UserName, Loaded.Password, Loaded.CloudUsername, Loaded.CloudPassword, Loaded.SerialNumber})
             Assert.Equal({Saved.Port, Saved.ActiveServer, Saved.VPNMode, True}, {Loaded.Port, Loaded.ActiveServer, Loaded.VPNMode, Loaded.IsEncrypted})
         Next
+    End Sub
+
+    <Fact>
+    Public Sub PlainTextRowLoadsAsPlainText()
+        Directory.CreateDirectory(Folder)
+        File.WriteAllText(Folder & "PremServSet23.xml", "<dsServerSet><tblServers><ServerName>Old</ServerName><ServerLocation>OLDPC\SQL</ServerLocation><Port>1500</Port></tblServers></dsServerSet>")
+
+        Dim ServSet As New clServerSet(clServerSet.ObberenApplication.Premium2023)
+        Dim Loaded As clServerSetDT = ServSet("old")
+        Assert.Equal("OLDPC\SQL", Loaded.ServerLocation)
+        Assert.False(Loaded.IsEncrypted)
+        Assert.Equal(",1500", Loaded.PortString)
+    End Sub
+
+    <Fact>
+    Public Sub ListLookups()
+        Dim ServSet As New clServerSet(clServerSet.ObberenApplication.Premium2023)
+        Assert.Equal(0, ServSet.Count)
+        ServSet.Add(NewEntry("Main", False))
+        ServSet.Add(NewEntry("Backup", True))
+        ServSet.Add(NewEntry("Main", True))
+
+        Assert.Same(ServSet(0), ServSet("MAIN"))
+        Assert.Equal("", ServSet("Unknown").ServerName)
+        Assert.Equal(3, ServSet.Count)
+        Assert.Same(ServSet(1), ServSet.ActiveServer)
+        Assert.True(ServSet.Contains("backup"))
+        Assert.False(ServSet.Contains("Unknown"))
+
+        Dim First As clServerSetDT = ServSet(0)
+        ServSet.Remove("Main")
+        Assert.Equal(2, ServSet.Count)
+        Assert.Same(First, ServSet("Main"))
+        Assert.Equal("", New clServerSetDT().PortString)
     End Sub
 End Class
