@@ -1,5 +1,6 @@
 ''' <summary>
-''' Licence file of clProdSet: the activation and its last check.
+''' Licence file of clProdSet: the activation and its last check. Its row holds the lease row's
+''' columns and the activation's.
 ''' </summary>
 Public Class dsProdSet
     Inherits DataSet
@@ -48,24 +49,11 @@ Public Class dsProdSet
     End Class
 
     Public Class tblProdSetRow
-        Inherits DataRow
+        Inherits dsProdSetL.tblProdSetLRow
 
         Friend Sub New(ByVal Builder As DataRowBuilder)
             MyBase.New(Builder)
         End Sub
-
-        Public Property ProdID As String
-            Get
-                Return Me("ProdID")
-            End Get
-            Set(ByVal Value As String)
-                Me("ProdID") = Value
-            End Set
-        End Property
-
-        Public Function IsProdIDNull() As Boolean
-            Return IsNull("ProdID")
-        End Function
 
         Public Property InstallKey As String
             Get
@@ -104,110 +92,6 @@ Public Class dsProdSet
 
         Public Function IsCompanyNull() As Boolean
             Return IsNull("Company")
-        End Function
-
-        Public Property Set1 As String
-            Get
-                Return Me("Set1")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set1") = Value
-            End Set
-        End Property
-
-        Public Function IsSet1Null() As Boolean
-            Return IsNull("Set1")
-        End Function
-
-        Public Property Set2 As String
-            Get
-                Return Me("Set2")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set2") = Value
-            End Set
-        End Property
-
-        Public Function IsSet2Null() As Boolean
-            Return IsNull("Set2")
-        End Function
-
-        Public Property Set3 As String
-            Get
-                Return Me("Set3")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set3") = Value
-            End Set
-        End Property
-
-        Public Function IsSet3Null() As Boolean
-            Return IsNull("Set3")
-        End Function
-
-        Public Property Set4 As String
-            Get
-                Return Me("Set4")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set4") = Value
-            End Set
-        End Property
-
-        Public Function IsSet4Null() As Boolean
-            Return IsNull("Set4")
-        End Function
-
-        Public Property Set5 As String
-            Get
-                Return Me("Set5")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set5") = Value
-            End Set
-        End Property
-
-        Public Function IsSet5Null() As Boolean
-            Return IsNull("Set5")
-        End Function
-
-        Public Property Set6 As String
-            Get
-                Return Me("Set6")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set6") = Value
-            End Set
-        End Property
-
-        Public Function IsSet6Null() As Boolean
-            Return IsNull("Set6")
-        End Function
-
-        Public Property Set7 As String
-            Get
-                Return Me("Set7")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set7") = Value
-            End Set
-        End Property
-
-        Public Function IsSet7Null() As Boolean
-            Return IsNull("Set7")
-        End Function
-
-        Public Property Set8 As String
-            Get
-                Return Me("Set8")
-            End Get
-            Set(ByVal Value As String)
-                Me("Set8") = Value
-            End Set
-        End Property
-
-        Public Function IsSet8Null() As Boolean
-            Return IsNull("Set8")
         End Function
     End Class
 End Class
