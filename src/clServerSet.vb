@@ -168,7 +168,7 @@ Public Class clServerSet
                                 End Select
 
                             Catch ex As Exception
-                                ServSetDT.UserName = ""
+                                ServSetDT.UserName = If(tRow.IsIsEncryptedNull, tRow.UserName, "")
                             End Try
 
                         End If
@@ -190,7 +190,7 @@ Public Class clServerSet
 
                                 End Select
                             Catch ex As Exception
-                                ServSetDT.Password = ""
+                                ServSetDT.Password = If(tRow.IsIsEncryptedNull, tRow.Password, "")
                             End Try
 
                         End If
@@ -216,7 +216,7 @@ Public Class clServerSet
 
 
                             Catch ex As Exception
-                                ServSetDT.CloudUsername = ""
+                                ServSetDT.CloudUsername = If(tRow.IsIsEncryptedNull, tRow.CloudUsername, "")
                             End Try
 
                         End If
@@ -240,7 +240,7 @@ Public Class clServerSet
                                 End Select
 
                             Catch ex As Exception
-                                ServSetDT.CloudPassword = ""
+                                ServSetDT.CloudPassword = If(tRow.IsIsEncryptedNull, tRow.CloudPassword, "")
                             End Try
                         End If
 
@@ -264,7 +264,7 @@ Public Class clServerSet
                                 End Select
 
                             Catch ex As Exception
-                                ServSetDT.SerialNumber = ""
+                                ServSetDT.SerialNumber = If(tRow.IsIsEncryptedNull, tRow.SerialNumber, "")
                             End Try
                         End If
 
@@ -305,7 +305,19 @@ Public Class clServerSet
     ''' </summary>
     Public Sub SaveSettings()
         Dim ServSet As New dsServerSet
-        Dim Key As String = If(AppSettingFor = ObberenApplication.Premium2022, Ownership2022, Ownership)
+        Dim Key As String = Ownership
+        Select Case AppSettingFor
+            Case ObberenApplication.Premium2022
+                Key = Ownership2022
+            Case ObberenApplication.Enterprise2017
+                Key = Ownership2017
+            Case ObberenApplication.Enterprise2014
+                Key = Ownership2014
+            Case ObberenApplication.Enterprise2013
+                Key = Ownership2013
+            Case ObberenApplication.Enterprise2012
+                Key = Ownership2012
+        End Select
         Dim tRow As dsServerSet.tblServersRow
         For iCnt As Integer = 0 To InnerList.Count - 1
             Dim ServSetDT As clServerSetDT = CType(InnerList.Item(iCnt), clServerSetDT)
@@ -364,6 +376,14 @@ Public Class clServerSet
                 SaveSetFile = PremiumServerSet
             Case ObberenApplication.Premium2022
                 SaveSetFile = PremiumServerSet2022
+            Case ObberenApplication.Enterprise2017
+                SaveSetFile = EnterpriseServerSet2017
+            Case ObberenApplication.Enterprise2014
+                SaveSetFile = EnterpriseServerSet2014
+            Case ObberenApplication.Enterprise2013
+                SaveSetFile = EnterpriseServerSet2013
+            Case ObberenApplication.Enterprise2012
+                SaveSetFile = EnterpriseServerSet2012
         End Select
 
         ' WriteXml does not create missing folders, so the folder is made first.

@@ -17,6 +17,7 @@ Public Class clServerSetTests
     <Theory>
     <InlineData(clServerSet.ObberenApplication.Premium2023)>
     <InlineData(clServerSet.ObberenApplication.Premium2022)>
+    <InlineData(clServerSet.ObberenApplication.Enterprise2017)>
     Public Sub SavedListIsReadBack(ByVal Edition As clServerSet.ObberenApplication)
         Dim ServSet As New clServerSet(Edition)
         ServSet.Add(NewEntry("Main", False))
@@ -36,11 +37,11 @@ Public Class clServerSetTests
     <Fact>
     Public Sub PlainTextRowLoadsAsPlainText()
         Directory.CreateDirectory(Folder)
-        File.WriteAllText(Folder & "PremServSet23.xml", "<dsServerSet><tblServers><ServerName>Old</ServerName><ServerLocation>OLDPC\SQL</ServerLocation><Port>1500</Port></tblServers></dsServerSet>")
+        File.WriteAllText(Folder & "PremServSet23.xml", "<dsServerSet><tblServers><ServerName>Old</ServerName><ServerLocation>OLDPC\SQL</ServerLocation><UserName>sa</UserName><Password>pw</Password><Port>1500</Port></tblServers></dsServerSet>")
 
         Dim ServSet As New clServerSet(clServerSet.ObberenApplication.Premium2023)
         Dim Loaded As clServerSetDT = ServSet("old")
-        Assert.Equal("OLDPC\SQL", Loaded.ServerLocation)
+        Assert.Equal({"OLDPC\SQL", "sa", "pw"}, {Loaded.ServerLocation, Loaded.UserName, Loaded.Password})
         Assert.False(Loaded.IsEncrypted)
         Assert.Equal(",1500", Loaded.PortString)
     End Sub
