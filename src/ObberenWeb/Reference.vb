@@ -9,35 +9,6 @@ Imports System.Xml.Serialization
 Namespace ObberenWeb
     
     ''' <summary>
-    ''' Handlers must match this signature; the finished update check's result arrives in e.
-    ''' </summary>
-    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.9032.0")>  _
-    Public Delegate Sub UpdatesCheckCompletedEventHandler(ByVal sender As Object, ByVal e As UpdatesCheckCompletedEventArgs)
-    
-    '''<remarks/>
-    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.9032.0"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
-    Public Class UpdatesCheckCompletedEventArgs
-        Inherits System.ComponentModel.AsyncCompletedEventArgs
-        
-        Private results() As Object
-        
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(exception, cancelled, userState)
-            Me.results = results
-        End Sub
-        
-        '''<remarks/>
-        Public ReadOnly Property Result() As clUpdate
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),clUpdate)
-            End Get
-        End Property
-    End Class
-    
-    ''' <summary>
     ''' Client of the licence web service. Its address is the calling program's appSettings
     ''' entry "ObberenWeb.PalladWebWPF"; no address is written here.
     ''' </summary>
