@@ -126,17 +126,17 @@ Public Class clServerSet
                             Try
                                 Select Case AppSettingFor
                                     Case ObberenApplication.Premium2023
-                                        ServSetDT.ServerLocation = CType(oEnc.uDecryptString(tRow.ServerLocation, Ownership), String)
+                                        ServSetDT.ServerLocation = oEnc.uDecryptString(tRow.ServerLocation, Ownership)
                                     Case ObberenApplication.Premium2022
-                                        ServSetDT.ServerLocation = CType(oEnc.uDecryptString(tRow.ServerLocation, Ownership2022), String)
+                                        ServSetDT.ServerLocation = oEnc.uDecryptString(tRow.ServerLocation, Ownership2022)
                                     Case ObberenApplication.Enterprise2017
-                                        ServSetDT.ServerLocation = CType(oEnc.uDecryptString(tRow.ServerLocation, Ownership2017), String)
+                                        ServSetDT.ServerLocation = oEnc.uDecryptString(tRow.ServerLocation, Ownership2017)
                                     Case ObberenApplication.Enterprise2014
-                                        ServSetDT.ServerLocation = CType(oEnc.uDecryptString(tRow.ServerLocation, Ownership2014), String)
+                                        ServSetDT.ServerLocation = oEnc.uDecryptString(tRow.ServerLocation, Ownership2014)
                                     Case ObberenApplication.Enterprise2013
-                                        ServSetDT.ServerLocation = CType(oEnc.uDecryptString(tRow.ServerLocation, Ownership2013), String)
+                                        ServSetDT.ServerLocation = oEnc.uDecryptString(tRow.ServerLocation, Ownership2013)
                                     Case ObberenApplication.Enterprise2012
-                                        ServSetDT.ServerLocation = CType(oEnc.uDecryptString(tRow.ServerLocation, Ownership2012), String)
+                                        ServSetDT.ServerLocation = oEnc.uDecryptString(tRow.ServerLocation, Ownership2012)
 
                                 End Select
 
@@ -144,7 +144,7 @@ Public Class clServerSet
                                 If tRow.IsIsEncryptedNull = False Then
                                     ServSetDT.ServerLocation = ""
                                 Else
-                                    ServSetDT.ServerLocation = CType(tRow.ServerLocation, String)
+                                    ServSetDT.ServerLocation = tRow.ServerLocation
                                     ServSetDT.IsEncrypted = False
                                 End If
                             End Try
@@ -154,17 +154,17 @@ Public Class clServerSet
                             Try
                                 Select Case AppSettingFor
                                     Case ObberenApplication.Premium2023
-                                        ServSetDT.UserName = CType(oEnc.uDecryptString(tRow.UserName, Ownership), String)
+                                        ServSetDT.UserName = oEnc.uDecryptString(tRow.UserName, Ownership)
                                     Case ObberenApplication.Premium2022
-                                        ServSetDT.UserName = CType(oEnc.uDecryptString(tRow.UserName, Ownership2022), String)
+                                        ServSetDT.UserName = oEnc.uDecryptString(tRow.UserName, Ownership2022)
                                     Case ObberenApplication.Enterprise2017
-                                        ServSetDT.UserName = CType(oEnc.uDecryptString(tRow.UserName, Ownership2017), String)
+                                        ServSetDT.UserName = oEnc.uDecryptString(tRow.UserName, Ownership2017)
                                     Case ObberenApplication.Enterprise2014
-                                        ServSetDT.UserName = CType(oEnc.uDecryptString(tRow.UserName, Ownership2014), String)
+                                        ServSetDT.UserName = oEnc.uDecryptString(tRow.UserName, Ownership2014)
                                     Case ObberenApplication.Enterprise2013
-                                        ServSetDT.UserName = CType(oEnc.uDecryptString(tRow.UserName, Ownership2013), String)
+                                        ServSetDT.UserName = oEnc.uDecryptString(tRow.UserName, Ownership2013)
                                     Case ObberenApplication.Enterprise2012
-                                        ServSetDT.UserName = CType(oEnc.uDecryptString(tRow.UserName, Ownership2012), String)
+                                        ServSetDT.UserName = oEnc.uDecryptString(tRow.UserName, Ownership2012)
                                 End Select
 
                             Catch ex As Exception
@@ -176,17 +176,17 @@ Public Class clServerSet
                             Try
                                 Select Case AppSettingFor
                                     Case ObberenApplication.Premium2023
-                                        ServSetDT.Password = CType(oEnc.uDecryptString(tRow.Password, Ownership), String)
+                                        ServSetDT.Password = oEnc.uDecryptString(tRow.Password, Ownership)
                                     Case ObberenApplication.Premium2022
-                                        ServSetDT.Password = CType(oEnc.uDecryptString(tRow.Password, Ownership2022), String)
+                                        ServSetDT.Password = oEnc.uDecryptString(tRow.Password, Ownership2022)
                                     Case ObberenApplication.Enterprise2017
-                                        ServSetDT.Password = CType(oEnc.uDecryptString(tRow.Password, Ownership2017), String)
+                                        ServSetDT.Password = oEnc.uDecryptString(tRow.Password, Ownership2017)
                                     Case ObberenApplication.Enterprise2014
-                                        ServSetDT.Password = CType(oEnc.uDecryptString(tRow.Password, Ownership2014), String)
+                                        ServSetDT.Password = oEnc.uDecryptString(tRow.Password, Ownership2014)
                                     Case ObberenApplication.Enterprise2013
-                                        ServSetDT.Password = CType(oEnc.uDecryptString(tRow.Password, Ownership2013), String)
+                                        ServSetDT.Password = oEnc.uDecryptString(tRow.Password, Ownership2013)
                                     Case ObberenApplication.Enterprise2012
-                                        ServSetDT.Password = CType(oEnc.uDecryptString(tRow.Password, Ownership2012), String)
+                                        ServSetDT.Password = oEnc.uDecryptString(tRow.Password, Ownership2012)
 
                                 End Select
                             Catch ex As Exception
@@ -200,17 +200,17 @@ Public Class clServerSet
 
                                 Select Case AppSettingFor
                                     Case ObberenApplication.Premium2023
-                                        ServSetDT.CloudUsername = CType(oEnc.uDecryptString(tRow.CloudUsername, Ownership), String)
+                                        ServSetDT.CloudUsername = oEnc.uDecryptString(tRow.CloudUsername, Ownership)
                                     Case ObberenApplication.Premium2022
-                                        ServSetDT.CloudUsername = CType(oEnc.uDecryptString(tRow.CloudUsername, Ownership2022), String)
+                                        ServSetDT.CloudUsername = oEnc.uDecryptString(tRow.CloudUsername, Ownership2022)
                                     Case ObberenApplication.Enterprise2017
-                                        ServSetDT.CloudUsername = CType(oEnc.uDecryptString(tRow.CloudUsername, Ownership2017), String)
+                                        ServSetDT.CloudUsername = oEnc.uDecryptString(tRow.CloudUsername, Ownership2017)
                                     Case ObberenApplication.Enterprise2014
-                                        ServSetDT.CloudUsername = CType(oEnc.uDecryptString(tRow.CloudUsername, Ownership2014), String)
+                                        ServSetDT.CloudUsername = oEnc.uDecryptString(tRow.CloudUsername, Ownership2014)
                                     Case ObberenApplication.Enterprise2013
-                                        ServSetDT.CloudUsername = CType(oEnc.uDecryptString(tRow.CloudUsername, Ownership2013), String)
+                                        ServSetDT.CloudUsername = oEnc.uDecryptString(tRow.CloudUsername, Ownership2013)
                                     Case ObberenApplication.Enterprise2012
-                                        ServSetDT.CloudUsername = CType(oEnc.uDecryptString(tRow.CloudUsername, Ownership2012), String)
+                                        ServSetDT.CloudUsername = oEnc.uDecryptString(tRow.CloudUsername, Ownership2012)
 
                                 End Select
 
@@ -225,17 +225,17 @@ Public Class clServerSet
                             Try
                                 Select Case AppSettingFor
                                     Case ObberenApplication.Premium2023
-                                        ServSetDT.CloudPassword = CType(oEnc.uDecryptString(tRow.CloudPassword, Ownership), String)
+                                        ServSetDT.CloudPassword = oEnc.uDecryptString(tRow.CloudPassword, Ownership)
                                     Case ObberenApplication.Premium2022
-                                        ServSetDT.CloudPassword = CType(oEnc.uDecryptString(tRow.CloudPassword, Ownership2022), String)
+                                        ServSetDT.CloudPassword = oEnc.uDecryptString(tRow.CloudPassword, Ownership2022)
                                     Case ObberenApplication.Enterprise2017
-                                        ServSetDT.CloudPassword = CType(oEnc.uDecryptString(tRow.CloudPassword, Ownership2017), String)
+                                        ServSetDT.CloudPassword = oEnc.uDecryptString(tRow.CloudPassword, Ownership2017)
                                     Case ObberenApplication.Enterprise2014
-                                        ServSetDT.CloudPassword = CType(oEnc.uDecryptString(tRow.CloudPassword, Ownership2014), String)
+                                        ServSetDT.CloudPassword = oEnc.uDecryptString(tRow.CloudPassword, Ownership2014)
                                     Case ObberenApplication.Enterprise2013
-                                        ServSetDT.CloudPassword = CType(oEnc.uDecryptString(tRow.CloudPassword, Ownership2013), String)
+                                        ServSetDT.CloudPassword = oEnc.uDecryptString(tRow.CloudPassword, Ownership2013)
                                     Case ObberenApplication.Enterprise2012
-                                        ServSetDT.CloudPassword = CType(oEnc.uDecryptString(tRow.CloudPassword, Ownership2012), String)
+                                        ServSetDT.CloudPassword = oEnc.uDecryptString(tRow.CloudPassword, Ownership2012)
 
                                 End Select
 
@@ -249,17 +249,17 @@ Public Class clServerSet
                             Try
                                 Select Case AppSettingFor
                                     Case ObberenApplication.Premium2023
-                                        ServSetDT.SerialNumber = CType(oEnc.uDecryptString(tRow.SerialNumber, Ownership), String)
+                                        ServSetDT.SerialNumber = oEnc.uDecryptString(tRow.SerialNumber, Ownership)
                                     Case ObberenApplication.Premium2022
-                                        ServSetDT.SerialNumber = CType(oEnc.uDecryptString(tRow.SerialNumber, Ownership2022), String)
+                                        ServSetDT.SerialNumber = oEnc.uDecryptString(tRow.SerialNumber, Ownership2022)
                                     Case ObberenApplication.Enterprise2017
-                                        ServSetDT.SerialNumber = CType(oEnc.uDecryptString(tRow.SerialNumber, Ownership2017), String)
+                                        ServSetDT.SerialNumber = oEnc.uDecryptString(tRow.SerialNumber, Ownership2017)
                                     Case ObberenApplication.Enterprise2014
-                                        ServSetDT.SerialNumber = CType(oEnc.uDecryptString(tRow.SerialNumber, Ownership2014), String)
+                                        ServSetDT.SerialNumber = oEnc.uDecryptString(tRow.SerialNumber, Ownership2014)
                                     Case ObberenApplication.Enterprise2013
-                                        ServSetDT.SerialNumber = CType(oEnc.uDecryptString(tRow.SerialNumber, Ownership2013), String)
+                                        ServSetDT.SerialNumber = oEnc.uDecryptString(tRow.SerialNumber, Ownership2013)
                                     Case ObberenApplication.Enterprise2012
-                                        ServSetDT.SerialNumber = CType(oEnc.uDecryptString(tRow.SerialNumber, Ownership2012), String)
+                                        ServSetDT.SerialNumber = oEnc.uDecryptString(tRow.SerialNumber, Ownership2012)
 
                                 End Select
 
@@ -324,37 +324,37 @@ Public Class clServerSet
             tRow = ServSet.tblServers.NewtblServersRow
             tRow.ServerName = ServSetDT.ServerName
             Try
-                tRow.ServerLocation = CType(oEnc.uEncryptString(ServSetDT.ServerLocation, Key), String)
+                tRow.ServerLocation = oEnc.uEncryptString(ServSetDT.ServerLocation, Key)
             Catch ex As Exception
                 tRow.ServerLocation = ""
             End Try
 
             Try
-                tRow.UserName = CType(oEnc.uEncryptString(ServSetDT.UserName, Key), String)
+                tRow.UserName = oEnc.uEncryptString(ServSetDT.UserName, Key)
             Catch ex As Exception
                 tRow.UserName = ""
             End Try
 
             Try
-                tRow.Password = CType(oEnc.uEncryptString(ServSetDT.Password, Key), String)
+                tRow.Password = oEnc.uEncryptString(ServSetDT.Password, Key)
             Catch ex As Exception
                 tRow.Password = ""
             End Try
 
             Try
-                tRow.CloudUsername = CType(oEnc.uEncryptString(ServSetDT.CloudUsername, Key), String)
+                tRow.CloudUsername = oEnc.uEncryptString(ServSetDT.CloudUsername, Key)
             Catch ex As Exception
                 tRow.CloudUsername = ""
             End Try
 
             Try
-                tRow.CloudPassword = CType(oEnc.uEncryptString(ServSetDT.CloudPassword, Key), String)
+                tRow.CloudPassword = oEnc.uEncryptString(ServSetDT.CloudPassword, Key)
             Catch ex As Exception
                 tRow.CloudPassword = ""
             End Try
 
             Try
-                tRow.SerialNumber = CType(oEnc.uEncryptString(ServSetDT.SerialNumber, Key), String)
+                tRow.SerialNumber = oEnc.uEncryptString(ServSetDT.SerialNumber, Key)
             Catch ex As Exception
                 tRow.SerialNumber = ""
             End Try
