@@ -16,9 +16,9 @@ Public Class clServerSetDBSMS
     Private FolderLocation As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Obberen\"
     Private SMSDBServerSet As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Obberen\SMSDBServSet13.xml"
 
-    Public Sub New(ByVal ObberenApplication)
+    Public Sub New(ByVal PalladApp As ObberenApplication)
         Me.oEnc = New clEncryption()
-        Me.AppSettingFor = ObberenApplication
+        Me.AppSettingFor = PalladApp
 
         Dim ServSetFile As String = ""
         ' Only SMS2013 sets a path. Any other value leaves it empty, so the FileInfo call
@@ -197,8 +197,7 @@ Public Class clServerSetDBSMS
                 If StrComp(objServer.ServerName, ServerName, CompareMethod.Text) = 0 Then Return objServer
             Next
 
-            Dim objNewServer As clServerSetDB = New clServerSetDB
-            Return objNewServer
+            Return New clServerSetDB
         End Get
     End Property
     ''' <summary>
@@ -215,8 +214,7 @@ Public Class clServerSetDBSMS
                 Return objServer
             Next
 
-            Dim objNewServer As clServerSetDB = New clServerSetDB
-            Return objNewServer
+            Return New clServerSetDB
         End Get
     End Property
 
